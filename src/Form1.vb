@@ -58,7 +58,7 @@ Public Class Form1
 
         Me.Text = Application.ProductName & " - Profile: " & _runtime.ProfileName & " V " & Application.ProductVersion
         DarkModeHelper.UseImmersiveDarkMode(Me.Handle, True)
-        MenuStrip1.Renderer = New MenuRenderer()
+        MenuStrip1.Renderer = New DarkMenuRenderer()
 
         Logger.Write("Form1.Load: Fill audio devices")
         FillAudioDevices(cbRecordAudioDevice, DataFlow.Capture)
@@ -1059,6 +1059,8 @@ Public Class Form1
     End Sub
 
     Private Sub ToolStripMenuItemCenter_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItemCenter.Click
+        OnRequestShowMain()
+        Me.CenterToScreen()
     End Sub
 
     ''' <summary>

@@ -39,9 +39,9 @@ Public NotInheritable Class Logger
     '  INITIALISIERUNG
     ' ======================================================================
     Public Shared Sub Initialize(profilePath As String, enabled As Boolean)
-        ' Only the first call takes effect. Later calls with other settings are ignored until
-        ' Shutdown.
-        If _initialized Then Return
+        ' A running logger ignores later calls until Shutdown; one initialized disabled can still
+        ' be started.
+        If _initialized AndAlso _enabled Then Return
 
         _enabled = enabled
         If Not _enabled Then

@@ -161,7 +161,7 @@ Public Class ProfileManager
         Next
 
         ' Copy all subdirectories
-        For Each dir In Directory.GetDirectories(sourceDir)
+        For Each dir As String In Directory.GetDirectories(sourceDir)
             Dim targetSubDir = Path.Combine(targetDir, Path.GetFileName(dir))
             ' Recursion depth follows the folder nesting of the source profile.
             CopyDirectory(dir, targetSubDir)

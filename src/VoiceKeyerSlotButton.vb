@@ -37,7 +37,11 @@ Public Class VoiceKeyerSlotButton
         Get
             ' Requires 72×54 logical pixels scaled by DPI, in integer math; at 144 DPI that is
             ' 108×81 pixels.
-            Return ClientSize.Width * 96 >= 72 * DeviceDpi AndAlso ClientSize.Height * 96 >= 54 * DeviceDpi
+            Dim dpi As Integer
+            Using g = CreateGraphics()
+                dpi = CInt(g.DpiX)
+            End Using
+            Return ClientSize.Width * 96 >= 72 * dpi AndAlso ClientSize.Height * 96 >= 54 * dpi
         End Get
     End Property
 

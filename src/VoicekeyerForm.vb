@@ -388,7 +388,7 @@ Partial Public Class VoiceKeyerForm
         AddHandler _radioStateTimer.Tick, Sub() UpdateRadioState(_currentSession IsNot Nothing AndAlso _currentSession.IsConnected)
         _radioStateTimer.Start()
 
-        MenuStrip1.Renderer = New MenuRenderer()
+        MenuStrip1.Renderer = New DarkMenuRenderer()
         Me.Text = Application.ProductName & " Profile: " & _runtime.ProfileName
 
         DarkModeHelper.UseImmersiveDarkMode(Me.Handle, True)
@@ -466,13 +466,7 @@ Partial Public Class VoiceKeyerForm
             Exit Sub
         End If
 
-
-        If _runtime.Config.GetValue("General", "KeyValid", "0") = "1" Then
-            Dim callsign As String = _runtime.Config.GetValue("General", "KeyCallsign", "")
-            UpdateDonationUI(callsign)
-        Else
-            UpdateDonationUI(Nothing)
-        End If
+        CheckStoredDonationKey()
     End Sub
 
     Private Sub UpdateDonationUI(callsign As String)
