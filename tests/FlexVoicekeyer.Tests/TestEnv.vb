@@ -1,0 +1,126 @@
+Imports System.IO
+Imports System.Reflection
+Imports NAudio.Wave
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Puts settings, the radio file and the sound devices of the stand-ins into a temporary folder,
+''' and helps the tests drive the windows: pumping, private members, and the modal message boxes.
+''' </summary>
+Friend Module TestEnv
+    Friend ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "vk-tests-" & Guid.NewGuid().ToString("N"))
+    Friend ReadOnly RadiosFile As String = Path.Combine(Root, "radios.txt")
+    Friend ReadOnly SoundDir As String = Path.Combine(Root, "sound")
+    Private _stamp As New DateTime(2030, 1, 1)
+
+    Friend Const ReadyRadio As String = "radio serial=LAN-1 model=FLEX-6600 ip=127.0.0.1 bound=A" & vbLf &
+        "client id=A handle=1" & vbLf & "slice handle=1 freq=14.2 dax=1 tx=yes" & vbLf &
+        "radio serial=WAN-1 model=FLEX-8600 ip=127.0.0.2 remote=yes" & vbLf &
+        "client id=R handle=7" & vbLf & "slice handle=7 freq=7.15 dax=1 tx=yes"
+
+    Sub New()
+        Directory.CreateDirectory(SoundDir)
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(Root, "data"))
+        Environment.SetEnvironmentVariable("TMPDIR", Root)
+        Environment.SetEnvironmentVariable("FLEX_RADIOS_FILE", RadiosFile)
+        Environment.SetEnvironmentVariable("SOUNDCARD_DIR", SoundDir)
+        File.WriteAllText(Path.Combine(SoundDir, "devices.txt"),
+            "render|speakers|Speakers" & vbLf & "render|daxtx|DAX TX" & vbLf & "capture|mic|Microphone" & vbLf)
+        WriteWav(Path.Combine(SoundDir, "mic.wav"), 0.5F, 0.4)
+        WriteRadios(ReadyRadio)
+    End Sub
+
+    ''' <summary>Replaces the radio file; each version gets a newer time so the stand-in rereads it.</summary>
+    Friend Sub WriteRadios(text As String)
+        File.WriteAllText(RadiosFile, text)
+        _stamp = _stamp.AddSeconds(1)
+        File.SetLastWriteTimeUtc(RadiosFile, _stamp)
+    End Sub
+
+    ''' <summary>
+    ''' Takes the radios off the network and brings them back as new radios, so that discovery
+    ''' announces them again to the managers that a test starts.
+    ''' </summary>
+    Friend Sub Rediscover(Optional text As String = ReadyRadio)
+        WriteRadios("")
+        Threading.Thread.Sleep(1200)
+        WriteRadios(text)
+    End Sub
+
+    ''' <summary>A mono 48 kHz 16-bit tone of the given peak and length.</summary>
+    Friend Sub WriteWav(path As String, peak As Single, seconds As Double)
+        Using writer As New WaveFileWriter(path, New WaveFormat(48000, 16, 1))
+            For i = 0 To CInt(48000 * seconds) - 1
+                writer.WriteSample(CSng(peak * Math.Sin(2 * Math.PI * 440 * i / 48000)))
+            Next
+        End Using
+    End Sub
+
+    Friend Function NewRuntime() As AppRuntime
+        Dim runtime As New AppRuntime With {.GlobalConf = New GlobalConfig(), .ProfileName = "P" & Guid.NewGuid().ToString("N").Substring(0, 8)}
+        runtime.ProfilePath = Path.Combine(runtime.GlobalConf.BasePath, "Profiles", runtime.ProfileName)
+        runtime.Config = New IniConfig(runtime.ProfilePath)
+        Return runtime
+    End Function
+
+    ''' <summary>Runs the message loop until the condition holds or the time is up.</summary>
+    Friend Function WaitFor(condition As Func(Of Boolean), Optional milliseconds As Integer = 5000) As Boolean
+        Dim watch = Stopwatch.StartNew()
+        Do Until condition()
+            If watch.ElapsedMilliseconds > milliseconds Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+        Return True
+    End Function
+
+    Friend Function CallPrivate(target As Object, name As String, ParamArray args As Object()) As Object
+        Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(target, args)
+    End Function
+
+    Friend Function GetPrivate(target As Object, name As String) As Object
+        Return target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(target)
+    End Function
+
+    Friend Function ConnectedSession(serial As String) As RadioSession
+        Dim radio As Flex.Smoothlake.FlexLib.Radio = Nothing
+        Dim lan As New LanManager()
+        AddHandler lan.LocalRadiosUpdated, Sub(radios, searching) radio = If(radio, radios.FirstOrDefault(Function(r) r.Serial = serial))
+        lan.StartDiscovery()
+        Assert.True(WaitFor(Function() radio IsNot Nothing))
+        lan.ConnectToRadio(radio)
+        Dim session As New RadioSession()
+        session.Attach(radio)
+        Return session
+    End Function
+End Module
+
+''' <summary>
+''' While it lives, closes each message box that a modal loop shows and keeps its text; other
+''' dialogs go to the handler given.
+''' </summary>
+Friend Class Dialogs
+    Implements IDisposable
+
+    Private ReadOnly _timer As New Timer With {.Interval = 50}
+    Friend ReadOnly Messages As New List(Of String)
+
+    Friend Sub New(Optional handler As Action(Of Form) = Nothing)
+        AddHandler _timer.Tick, Sub()
+                                    For Each form In Application.OpenForms.Cast(Of Form).ToList()
+                                        If form.GetType().Name = "MessageBoxForm" Then
+                                            Messages.Add(CStr(GetPrivate(form, "msgbox_text")))
+                                            form.Close()
+                                        ElseIf form.Modal AndAlso handler IsNot Nothing Then
+                                            handler(form)
+                                        End If
+                                    Next
+                                End Sub
+        _timer.Start()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Dispose()
+    End Sub
+End Class
