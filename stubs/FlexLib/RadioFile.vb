@@ -29,8 +29,13 @@ Friend NotInheritable Class RadioFile
             Dim path = Environment.GetEnvironmentVariable("FLEX_RADIOS_FILE")
             Dim stamp = If(Not String.IsNullOrEmpty(path) AndAlso File.Exists(path), File.GetLastWriteTimeUtc(path), DateTime.MaxValue)
             If stamp = _lastWrite Then Return
+            Dim lines As String()
+            Try
+                lines = If(stamp = DateTime.MaxValue, New String() {}, File.ReadAllLines(path))
+            Catch ex As IOException
+                Return ' Being written just now: read on the next round.
+            End Try
             _lastWrite = stamp
-            Dim lines = If(stamp = DateTime.MaxValue, New String() {}, File.ReadAllLines(path))
             Apply(Parse(lines))
         End SyncLock
     End Sub

@@ -7,7 +7,7 @@ Public Class RadioTests
     Private ReadOnly _sessions As New List(Of RadioSession)
 
     Public Sub New()
-        Rediscover()
+        WriteRadios(ReadyRadio)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -30,6 +30,7 @@ Public Class RadioTests
         AddHandler lan.RadioConnected, Sub(r) connected.Add(r)
         lan.StartDiscovery()
         Assert.Empty(lists(0))
+        Rediscover()
         Assert.True(WaitFor(Function() lists.Last().Any(Function(r) r.Serial = "LAN-1")))
         Assert.DoesNotContain(lists.Last(), Function(r) r.IsWan)
 

@@ -33,14 +33,23 @@ Friend Module TestEnv
 
     ''' <summary>Replaces the radio file; each version gets a newer time so the stand-in rereads it.</summary>
     Friend Sub WriteRadios(text As String)
-        File.WriteAllText(RadiosFile, text)
+        ' The stand-in may be reading the file this moment.
+        Do Until WaitFor(Function()
+                             Try
+                                 File.WriteAllText(RadiosFile, text)
+                                 Return True
+                             Catch ex As IOException
+                                 Return False
+                             End Try
+                         End Function, 50)
+        Loop
         _stamp = _stamp.AddSeconds(1)
         File.SetLastWriteTimeUtc(RadiosFile, _stamp)
     End Sub
 
     ''' <summary>
     ''' Takes the radios off the network and brings them back as new radios, so that discovery
-    ''' announces them again to the managers that a test starts.
+    ''' announces them again to the managers that a test has started.
     ''' </summary>
     Friend Sub Rediscover(Optional text As String = ReadyRadio)
         WriteRadios("")
@@ -64,6 +73,66 @@ Friend Module TestEnv
         Return runtime
     End Function
 
+    ''' <summary>Lets the awaits in the windows continue on this thread.</summary>
+    Private Sub UseFormsContext()
+        Threading.SynchronizationContext.SetSynchronizationContext(New ThreadContext())
+    End Sub
+
+    ''' <summary>
+    ''' Posts to the message queue of the thread that made it.
+    ''' </summary>
+    Private Class ThreadContext
+        Inherits Threading.SynchronizationContext
+
+        Private ReadOnly _control As New Control()
+
+        Public Sub New()
+            _control.CreateControl()
+        End Sub
+
+        Public Overrides Sub Post(d As Threading.SendOrPostCallback, state As Object)
+            _control.BeginInvoke(d, state)
+        End Sub
+
+        Public Overrides Function CreateCopy() As Threading.SynchronizationContext
+            Return Me
+        End Function
+    End Class
+
+    Private ReadOnly _uiWork As New Concurrent.BlockingCollection(Of Action)
+
+    ''' <summary>
+    ''' Runs a test's windows on the one thread that all tests share, as a program has one: forms, their
+    ''' timers and the posts of their awaits stay on it. Exceptions come back to the test.
+    ''' </summary>
+    Friend Sub RunUi(work As Action)
+        Static ui As Threading.Thread
+        If ui Is Nothing Then
+            ui = New Threading.Thread(Sub()
+                                          For Each item In _uiWork.GetConsumingEnumerable()
+                                              item()
+                                          Next
+                                      End Sub) With {.IsBackground = True}
+            ui.SetApartmentState(Threading.ApartmentState.STA)
+            ui.Start()
+        End If
+        Dim failure As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+        Using done As New Threading.ManualResetEventSlim()
+            _uiWork.Add(Sub()
+                            Try
+                                UseFormsContext()
+                                work()
+                            Catch ex As Exception
+                                failure = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                            Finally
+                                done.Set()
+                            End Try
+                        End Sub)
+            done.Wait()
+        End Using
+        failure?.Throw()
+    End Sub
+
     ''' <summary>Runs the message loop until the condition holds or the time is up.</summary>
     Friend Function WaitFor(condition As Func(Of Boolean), Optional milliseconds As Integer = 5000) As Boolean
         Dim watch = Stopwatch.StartNew()
@@ -79,6 +148,10 @@ Friend Module TestEnv
         Return target.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(target, args)
     End Function
 
+    Friend Function CallShared(type As Type, name As String, ParamArray args As Object()) As Object
+        Return type.GetMethod(name, BindingFlags.Static Or BindingFlags.NonPublic).Invoke(Nothing, args)
+    End Function
+
     Friend Function GetPrivate(target As Object, name As String) As Object
         Return target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(target)
     End Function
@@ -88,6 +161,7 @@ Friend Module TestEnv
         Dim lan As New LanManager()
         AddHandler lan.LocalRadiosUpdated, Sub(radios, searching) radio = If(radio, radios.FirstOrDefault(Function(r) r.Serial = serial))
         lan.StartDiscovery()
+        Rediscover()
         Assert.True(WaitFor(Function() radio IsNot Nothing))
         lan.ConnectToRadio(radio)
         Dim session As New RadioSession()
