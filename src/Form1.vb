@@ -703,6 +703,8 @@ Public Class Form1
         ' configuration itself.
         _runtime.GlobalConf.SetValue("General", "NextProfile", selectedProfile)
 
+        ' Set first, as for Exit, so hide-on-close does not cancel the restart's close.
+        ExitRequested = True
         Application.Restart()
 
     End Sub
