@@ -218,15 +218,24 @@ Partial Public Class VoiceKeyerForm
                 ' Ctrl+F1 does not match F1.
                 If entry.Value = keyData Then
                     ' Bit 30 of the key message LParam is the previous key state. It is set on
-                    ' auto-repeat, so holding the key starts playback only once. The repeats are
-                    ' still swallowed by returning True.
-                    If (msg.LParam.ToInt64() And &H40000000L) = 0 Then TriggerSlotHotkey(entry.Key)
+                    ' auto-repeat, so holding the key starts playback only once. Mono sets it on
+                    ' every press, so a key also counts as new after a key was released. The
+                    ' repeats are still swallowed by returning True.
+                    If (msg.LParam.ToInt64() And &H40000000L) = 0 OrElse Not _localKeyHeld Then TriggerSlotHotkey(entry.Key)
+                    _localKeyHeld = True
                     Return True
                 End If
             Next
         End If
         Return MyBase.ProcessCmdKey(msg, keyData)
     End Function
+
+    Private _localKeyHeld As Boolean
+
+    Protected Overrides Sub OnKeyUp(e As KeyEventArgs)
+        _localKeyHeld = False
+        MyBase.OnKeyUp(e)
+    End Sub
 
     Private Function CheckBothHotkeys(ByVal slot As Integer, ByVal globalValue As Keys, ByVal localValue As Keys, ByVal commit As Boolean) As String
         Dim validationError As String = ValidateHotkey(localValue)
@@ -360,6 +369,8 @@ Partial Public Class VoiceKeyerForm
         If runtime Is Nothing Then Throw New ArgumentNullException(NameOf(runtime))
 
         InitializeComponent()
+        ' Key releases reach OnKeyUp from every control, for the local hotkeys.
+        KeyPreview = True
 
         _runtime = runtime
     End Sub

@@ -315,6 +315,13 @@ Public Class KeyerTests
                   Dim keyDown = Message.Create(Slot(1).Handle, &H100, New IntPtr(CInt(Keys.F7)), IntPtr.Zero)
                   Assert.True(CBool(CallPrivate(_form, "ProcessCmdKey", keyDown, Keys.F7)))
                   Assert.True(WaitFor(Function() Not Radio.Mox AndAlso Slot(1).State = SlotState.Idle))
+                  ' Held down, the key repeats without starting the slot; after a release it starts it.
+                  Dim repeat = Message.Create(Slot(1).Handle, &H100, New IntPtr(CInt(Keys.F7)), New IntPtr(&H40000001))
+                  Assert.True(CBool(CallPrivate(_form, "ProcessCmdKey", repeat, Keys.F7)))
+                  Assert.False(WaitFor(Function() Radio.Mox, 600))
+                  CallPrivate(_form, "OnKeyUp", New KeyEventArgs(Keys.F7))
+                  CallPrivate(_form, "ProcessCmdKey", repeat, Keys.F7)
+                  Assert.True(WaitFor(Function() Radio.Mox))
               End Sub)
     End Sub
 
