@@ -6,6 +6,14 @@ Imports NAudio.CoreAudioApi
 Imports NAudio.Wave.SampleProviders
 
 Namespace NAudio.Wave
+    Friend Module RealTime
+        ''' <summary>The whole blocks that the clock says are due, less those already handled.</summary>
+        Friend Function BytesDue(clock As Stopwatch, done As Long, format As WaveFormat) As Integer
+            Dim due = CLng(clock.Elapsed.TotalSeconds * format.AverageBytesPerSecond) - done
+            Return CInt(due - due Mod format.BlockAlign)
+        End Function
+    End Module
+
     Public Class WasapiCapture
         Implements IDisposable
 
@@ -44,8 +52,7 @@ Namespace NAudio.Wave
             Dim sent As Long = 0
             Do Until _stop
                 Thread.Sleep(20)
-                Dim due = CLng(clock.Elapsed.TotalSeconds * WaveFormat.AverageBytesPerSecond)
-                Dim count = CInt(due - sent) - CInt(due - sent) Mod WaveFormat.BlockAlign
+                Dim count = BytesDue(clock, sent, WaveFormat)
                 If count <= 0 Then Continue Do
                 Dim buffer(count - 1) As Byte
                 Dim read = If(source Is Nothing, 0, source.Read(buffer, 0, count))
@@ -104,8 +111,7 @@ Namespace NAudio.Wave
                     Dim played As Long = 0
                     Do Until _stop
                         Thread.Sleep(20)
-                        Dim due = CLng(clock.Elapsed.TotalSeconds * format.AverageBytesPerSecond)
-                        Dim count = CInt(due - played) - CInt(due - played) Mod format.BlockAlign
+                        Dim count = BytesDue(clock, played, format)
                         If count <= 0 Then Continue Do
                         Dim buffer(count - 1) As Byte
                         Dim read = _source.Read(buffer, 0, count)
