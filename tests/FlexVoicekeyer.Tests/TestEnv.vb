@@ -109,6 +109,8 @@ Friend Module TestEnv
         Static ui As Threading.Thread
         If ui Is Nothing Then
             ui = New Threading.Thread(Sub()
+                                          ' Closes a message box that comes up between tests.
+                                          Dim stray As New Dialogs(fallback:=True)
                                           For Each item In _uiWork.GetConsumingEnumerable()
                                               item()
                                           Next
@@ -177,11 +179,17 @@ End Module
 Friend Class Dialogs
     Implements IDisposable
 
+    Private Shared _open As Integer
+    Private ReadOnly _fallback As Boolean
     Private ReadOnly _timer As New Timer With {.Interval = 50}
     Friend ReadOnly Messages As New List(Of String)
 
-    Friend Sub New(Optional handler As Action(Of Form) = Nothing)
+    ''' <param name="fallback">Acts only while no other instance is open.</param>
+    Friend Sub New(Optional handler As Action(Of Form) = Nothing, Optional fallback As Boolean = False)
+        _fallback = fallback
+        If Not fallback Then _open += 1
         AddHandler _timer.Tick, Sub()
+                                    If _fallback AndAlso _open > 0 Then Return
                                     For Each form In Application.OpenForms.Cast(Of Form).ToList()
                                         If form.GetType().Name = "MessageBoxForm" Then
                                             Messages.Add(CStr(GetPrivate(form, "msgbox_text")))
@@ -195,6 +203,7 @@ Friend Class Dialogs
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If Not _fallback Then _open -= 1
         _timer.Dispose()
     End Sub
 End Class
