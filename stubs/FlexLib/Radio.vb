@@ -82,7 +82,13 @@ Public Class Radio
         _connected = True
         Report(NameOf(Connected))
         ' Like a real radio, the slices arrive in its status messages shortly after the connect.
-        Task.Delay(500).ContinueWith(Sub() ReportSlices(SliceList.ToArray()))
+        Task.Delay(500).ContinueWith(Sub()
+                                         Dim slices As Slice()
+                                         SyncLock SliceList
+                                             slices = SliceList.ToArray()
+                                         End SyncLock
+                                         ReportSlices(slices)
+                                     End Sub)
         Return True
     End Function
 
