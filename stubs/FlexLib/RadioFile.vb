@@ -24,20 +24,19 @@ Friend NotInheritable Class RadioFile
         End SyncLock
     End Function
 
+    ''' <summary>Called under the lock of Radios.</summary>
     Private Shared Sub Reload()
-        SyncLock _radios
-            Dim path = Environment.GetEnvironmentVariable("FLEX_RADIOS_FILE")
-            Dim stamp = If(Not String.IsNullOrEmpty(path) AndAlso File.Exists(path), File.GetLastWriteTimeUtc(path), DateTime.MaxValue)
-            If stamp = _lastWrite Then Return
-            Dim lines As String()
-            Try
-                lines = If(stamp = DateTime.MaxValue, New String() {}, File.ReadAllLines(path))
-            Catch ex As IOException
-                Return ' Being written just now: read on the next round.
-            End Try
-            _lastWrite = stamp
-            Apply(Parse(lines))
-        End SyncLock
+        Dim path = Environment.GetEnvironmentVariable("FLEX_RADIOS_FILE")
+        Dim stamp = If(Not String.IsNullOrEmpty(path) AndAlso File.Exists(path), File.GetLastWriteTimeUtc(path), DateTime.MaxValue)
+        If stamp = _lastWrite Then Return
+        Dim lines As String()
+        Try
+            lines = If(stamp = DateTime.MaxValue, New String() {}, File.ReadAllLines(path))
+        Catch ex As IOException
+            Return ' Being written just now: read on the next round.
+        End Try
+        _lastWrite = stamp
+        Apply(Parse(lines))
     End Sub
 
     Private Class Entry
