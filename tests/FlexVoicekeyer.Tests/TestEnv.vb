@@ -25,6 +25,8 @@ Friend Module TestEnv
         Environment.SetEnvironmentVariable("TMPDIR", Root)
         Environment.SetEnvironmentVariable("FLEX_RADIOS_FILE", RadiosFile)
         Environment.SetEnvironmentVariable("SOUNDCARD_DIR", SoundDir)
+        ' The update check fails at once on a closed port of this machine instead of waiting for DNS.
+        Environment.SetEnvironmentVariable("HTTPS_PROXY", "http://127.0.0.1:9")
         File.WriteAllText(Path.Combine(SoundDir, "devices.txt"),
             "render|speakers|Speakers" & vbLf & "render|daxtx|DAX TX" & vbLf & "capture|mic|Microphone" & vbLf)
         WriteWav(Path.Combine(SoundDir, "mic.wav"), 0.5F, 0.4)
