@@ -38,11 +38,14 @@ Public Class AboutAndUpdateTests
 
     <Fact>
     Public Sub VersionsCompareByNumericParts()
-        Dim updater As New Updater()
-        Assert.Equal(0, updater.CompareVersions("1.2", "1.2.0"))
-        Assert.Equal(1, updater.CompareVersions("1.10", "1.9"))
-        Assert.Equal(-1, updater.CompareVersions("1.0.0", "1.0.1"))
-        Assert.Throws(Of FormatException)(Sub() updater.CompareVersions("1.0.0", "1.1-beta"))
+        ' The updater is a window, so it is made on the windows' thread like every other.
+        RunUi(Sub()
+                  Dim updater As New Updater()
+                  Assert.Equal(0, updater.CompareVersions("1.2", "1.2.0"))
+                  Assert.Equal(1, updater.CompareVersions("1.10", "1.9"))
+                  Assert.Equal(-1, updater.CompareVersions("1.0.0", "1.0.1"))
+                  Assert.Throws(Of FormatException)(Sub() updater.CompareVersions("1.0.0", "1.1-beta"))
+              End Sub)
     End Sub
 
     <Fact>
