@@ -14,10 +14,10 @@ Friend Module TestEnv
     Friend ReadOnly SoundDir As String = Path.Combine(Root, "sound")
     Private _stamp As New DateTime(2030, 1, 1)
 
-    Friend Const ReadyRadio As String = "radio serial=LAN-1 model=FLEX-6600 ip=127.0.0.1 bound=A" & vbLf &
-        "client id=A handle=1" & vbLf & "slice handle=1 freq=14.2 dax=1 tx=yes" & vbLf &
-        "radio serial=WAN-1 model=FLEX-8600 ip=127.0.0.2 remote=yes" & vbLf &
+    Friend Const RemoteRadio As String = "radio serial=WAN-1 model=FLEX-8600 ip=127.0.0.2 remote=yes" & vbLf &
         "client id=R handle=7" & vbLf & "slice handle=7 freq=7.15 dax=1 tx=yes"
+    Friend Const ReadyRadio As String = "radio serial=LAN-1 model=FLEX-6600 ip=127.0.0.1 bound=A" & vbLf &
+        "client id=A handle=1" & vbLf & "slice handle=1 freq=14.2 dax=1 tx=yes" & vbLf & RemoteRadio
 
     Sub New()
         Directory.CreateDirectory(SoundDir)
@@ -50,11 +50,12 @@ Friend Module TestEnv
     End Sub
 
     ''' <summary>
-    ''' Takes the radios off the network and brings them back as new radios, so that discovery
-    ''' announces them again to the managers that a test has started.
+    ''' Takes the local radios off the network and brings them back as new radios, so that discovery
+    ''' announces them again to the managers that a test has started. The remote radio stays: SmartLink
+    ''' lists it at sign-in, which a window may already have done and connected it.
     ''' </summary>
     Friend Sub Rediscover(Optional text As String = ReadyRadio)
-        WriteRadios("")
+        WriteRadios(RemoteRadio)
         Threading.Thread.Sleep(1200)
         WriteRadios(text)
     End Sub
