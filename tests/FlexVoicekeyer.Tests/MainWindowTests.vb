@@ -38,14 +38,15 @@ Public Class MainWindowTests
         Dim profiles = Path.Combine(conf.BasePath, "Profiles")
         Directory.CreateDirectory(Path.Combine(profiles, "Next"))
         conf.SetValue("General", "NextProfile", "Next")
-        Dim titles As New List(Of String)
+        ' Keyed by window: a window that the update message box keeps open for another tick counts once.
+        Dim titles As New Dictionary(Of Form, String)
         ' The program runs on a thread of its own, as it would in its own process.
         Dim start As New Threading.Thread(
             Sub()
                 Using closer As New Timer With {.Interval = 200}
                     AddHandler closer.Tick, Sub()
                                                 For Each openForm In Application.OpenForms.Cast(Of Form)().ToList()
-                                                    If TypeOf openForm Is Form1 Then titles.Add(openForm.Text)
+                                                    If TypeOf openForm Is Form1 Then titles(openForm) = openForm.Text
                                                     openForm.Close()
                                                 Next
                                             End Sub
@@ -60,7 +61,7 @@ Public Class MainWindowTests
         Assert.True(start.Join(20000))
         Assert.Equal("Next", New GlobalConfig().GetValue("General", "LastProfile"))
         Assert.Equal(2, titles.Count)
-        Assert.All(titles, Sub(t) Assert.Contains("Profile: Next V", t))
+        Assert.All(titles.Values, Sub(t) Assert.Contains("Profile: Next V", t))
         Assert.True(File.Exists(Path.Combine(profiles, "Next", "config.ini")))
     End Sub
 
