@@ -994,6 +994,10 @@ Public Class Form1
             End If
         End If
 
+        ' Mono's NotifyIcon(IContainer) does not join the container, so components.Dispose would
+        ' never remove the tray icon, and the process would not end.
+        NotifyIcon1.Dispose()
+
         If _voiceKeyer IsNot Nothing AndAlso Not _voiceKeyer.IsDisposed Then
             _voiceKeyer.Close() ' close voicekeyer form first to avoid handle exception
         End If
