@@ -23,6 +23,7 @@ Public Class Auth0Client
         Dim user = Environment.UserName
         Dim refresh As String = Nothing
         If scope.Contains("offline_access") Then refresh = Sign(user & ":" & Guid.NewGuid().ToString("N"))
+        Console.Error.WriteLine("sign-in: interactive login of " & user)
         Return Task.FromResult(New Auth0User With {.IdToken = IdTokenFor(user), .RefreshToken = refresh})
     End Function
 
@@ -34,6 +35,7 @@ Public Class Auth0Client
             Throw New UnauthorizedAccessException("invalid_grant: unknown or revoked refresh token")
         End If
         Dim user = refresh.Substring(0, refresh.IndexOf(":"c))
+        Console.Error.WriteLine("sign-in: refresh token accepted for " & user)
         Return Task.FromResult(New JObject(New JProperty("id_token", IdTokenFor(user))))
     End Function
 

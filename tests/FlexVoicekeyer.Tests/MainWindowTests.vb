@@ -128,8 +128,13 @@ Public Class MainWindowTests
         RunUi(Sub()
                   _runtime.Config.SetBoolean("Radio", "AutoSmartLink", True)
                   _runtime.Config.SetBoolean("Radio", "AutoWan", True)
+                  Assert.True(New Auth0Service().LoginAsync(IntPtr.Zero).Result)
+                  Dim stored = SecureTokenStorage.LoadToken()
+                  Assert.NotNull(stored)
                   Dim f = Open()
                   Assert.True(WaitFor(Function() f.Label2.Text = "Remote connected" AndAlso f.btnSmartLink.Text = "disconnect SmartLink"))
+                  ' The start signed in with the stored refresh token; a new sign-in would have replaced it.
+                  Assert.Equal(stored, SecureTokenStorage.LoadToken())
                   Assert.Equal("FLEX-8600 | WAN-1", f.lbWANRadios.Items(0))
                   Assert.False(f.btnConnectLocal.Enabled)
                   Assert.Equal("WAN-1", _runtime.Config.GetValue("Radio", "LastConnectedWan"))
