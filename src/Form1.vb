@@ -208,6 +208,10 @@ Public Class Form1
 
         _radioSession = New RadioSession()
         _runtime.RadioSession = _radioSession
+        ' The toggles start off for each session, so a state left from the last one does not
+        ' carry over.
+        _moxState = False
+        _daxState = False
         AddHandler _radioSession.DebugMessage, AddressOf WriteOutput
         _radioSession.Attach(r)
 
@@ -646,7 +650,9 @@ Public Class Form1
 
         For Each d In devs
             cb.Items.Add(d.FriendlyName)
+            d.Dispose()
         Next
+        devEnum.Dispose()
 
     End Sub
 
@@ -984,10 +990,11 @@ Public Class Form1
     End Sub
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
 
-        ' Closing only hides the window when hide-on-close is set and no explicit exit was
-        ' requested. Exit from either menu or from RequestExit sets ExitRequested.
+        ' Closing only hides the window when hide-on-close is set, no explicit exit was requested
+        ' and the user closes it; a shutdown still closes. Exit from either menu or from
+        ' RequestExit sets ExitRequested.
         If Not ExitRequested Then
-            If cbHideOnClose.Checked Then
+            If cbHideOnClose.Checked AndAlso e.CloseReason = CloseReason.UserClosing Then
                 e.Cancel = True
                 Me.Hide()
                 Exit Sub

@@ -65,6 +65,8 @@ Public Class LanManager
         If radio Is Nothing Then Exit Sub
         ' Asking again to connect the radio that is already active and connected does nothing.
         If (_activeRadio Is radio) AndAlso radio.Connected Then Exit Sub
+        ' Another radio that is still the active one is let go first: one active connection.
+        If _activeRadio IsNot Nothing AndAlso _activeRadio IsNot radio Then Disconnect()
         _activeRadio = radio
         ' Removing before adding keeps a single subscription when the same radio is connected
         ' again.

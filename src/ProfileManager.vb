@@ -135,7 +135,7 @@ Public Class ProfileManager
     ''' <summary>
     ''' Sanitize profile name to be filesystem-safe
     ''' </summary>
-    Private Function SanitizeName(name As String) As String
+    Friend Shared Function SanitizeName(name As String) As String
         ' Remove invalid filename characters
         name = name.Trim()
         ' Path separators are among these characters, so a name stays one folder level: "a/b:c"

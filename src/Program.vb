@@ -91,7 +91,7 @@ Module Program
 
 
     ''' <summary>
-    ''' Trims the name but does not replace invalid filename characters.
+    ''' Trims the name and replaces invalid filename characters, as the profile manager does.
     ''' </summary>
     Private Function CreateInitialProfile(rootDirectory As String) As String
         ' Prompt user for profile name
@@ -103,7 +103,7 @@ Module Program
             Return Nothing ' User cancelled
         End If
 
-        profileName = profileName.Trim()
+        profileName = ProfileManager.SanitizeName(profileName)
 
         Dim profilePath As String = Path.Combine(rootDirectory, profileName)
 

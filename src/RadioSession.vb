@@ -23,8 +23,9 @@ Public Class RadioSession
     Private _lastTransmitState As Boolean
 
     Public Sub Attach(radio As Radio)
-        ' Nothing is ignored and any previously attached radio stays attached.
+        ' Nothing is ignored. A radio attached before is detached first and left connected.
         If radio Is Nothing Then Return
+        If _radio IsNot Nothing Then Disconnect(False)
 
         _radio = radio
 

@@ -94,6 +94,7 @@ Public Class Updater
 
                                       Me.lblTitle.Text = Application.ProductName & " - Update available"
                                       closecounter = 6
+                                      timerCount = 0
                                       Me.Button1.Text = "OK (" & closecounter & ")"
                                       ' Stopping first restarts the interval if the notice is
                                       ' shown again while it is still counting.
@@ -124,6 +125,7 @@ Public Class Updater
 
                         Me.lblTitle.Text = Application.ProductName & " - Update available"
                         closecounter = 6
+                        timerCount = 0
                         Me.Button1.Text = "OK (" & closecounter & ")"
                         Me.TimerAutoClose.Stop()
                         Me.TimerAutoClose.Start()

@@ -151,9 +151,9 @@ Public Class VoiceKeyerSlotButton
         ' adds the state color, so the icon's shape is tinted solid.
         Dim recolorMatrix As New ColorMatrix(New Single()() {New Single(4) {}, New Single(4) {}, New Single(4) {}, New Single() {0, 0, 0, 1, 0},
                                              New Single() {recolor.R / 255.0F, recolor.G / 255.0F, recolor.B / 255.0F, 0, 1}})
-        Using attributes = New ImageAttributes()
+        ' Each read of the resource makes a new bitmap, so it is disposed after drawing.
+        Using attributes = New ImageAttributes(), bmp = My.Resources.AutoRepeat
             attributes.SetColorMatrix(recolorMatrix)
-            Dim bmp = My.Resources.AutoRepeat
             e.Graphics.DrawImage(bmp, RepeatBounds, 0, 0, bmp.Width, bmp.Height, GraphicsUnit.Pixel, attributes)
         End Using
     End Sub
@@ -250,8 +250,9 @@ Public Class VoiceKeyerSlotButton
         If preferredSize > 26 Then preferredSize = 26
         If preferredSize < 8 Then preferredSize = 8
 
-        Dim bestFit As Single = preferredSize
         Dim minSize As Single = 8.0F
+        ' Text that does not fit even at the minimum size gets the minimum size.
+        Dim bestFit As Single = minSize
 
         Dim testSize As Single = preferredSize
         While testSize >= minSize

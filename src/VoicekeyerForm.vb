@@ -383,6 +383,9 @@ Partial Public Class VoiceKeyerForm
         _repeatCts?.Cancel()
         StopPlayback()
         SaveWindowPosition("Window_VoiceKeyer")
+        ' The runtime and its session outlive this window, so it stops following the radio.
+        RemoveHandler _runtime.RadioSessionChanged, AddressOf OnRadioSessionChanged
+        If _currentSession IsNot Nothing Then RemoveHandler _currentSession.ConnectionStateChanged, AddressOf OnRadioConnectionChanged
 
         MyBase.OnFormClosing(e)
     End Sub
@@ -786,6 +789,7 @@ Partial Public Class VoiceKeyerForm
         Try
             Dim enumerator As New MMDeviceEnumerator()
             Dim defaultDevice As MMDevice = enumerator.GetDefaultAudioEndpoint(DataFlow.Render, Role.Multimedia)
+            enumerator.Dispose()
             If defaultDevice Is Nothing Then Exit Sub
 
             If _pcOutputDevice IsNot Nothing Then
@@ -844,6 +848,7 @@ Partial Public Class VoiceKeyerForm
         Dim enumeratorEx As New MMDeviceEnumerator()
         Dim devices = enumeratorEx.EnumerateAudioEndPoints(DataFlow.Capture, DeviceState.Active)
         Dim targetDevice As MMDevice = devices.FirstOrDefault(Function(dev) dev.FriendlyName = deviceName)
+        enumeratorEx.Dispose()
 
         If targetDevice Is Nothing Then
             MessageBox.Show("Configured recording device not found.")
@@ -866,8 +871,15 @@ Partial Public Class VoiceKeyerForm
                                                           _waveWriter.Write(args.Buffer, 0, args.BytesRecorded)
                                                       End Sub
 
-        _audioCaptureDevice.StartRecording()
         _activeRecordingSlot = slotIndex
+        Try
+            _audioCaptureDevice.StartRecording()
+        Catch ex As Exception
+            ' A device that does not start is closed again, with the slot's file.
+            StopRecording()
+            MessageBox.Show(Me, "Recording failed: " & ex.Message, "Recording", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
+        End Try
 
         Dim button As VoiceKeyerSlotButton = _buttons.FirstOrDefault(Function(b) b.SlotIndex = slotIndex)
         If button IsNot Nothing Then

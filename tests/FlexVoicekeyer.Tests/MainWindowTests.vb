@@ -63,6 +63,18 @@ Public Class MainWindowTests
         Assert.Equal(2, titles.Count)
         Assert.All(titles.Values, Sub(t) Assert.Contains("Profile: Next V", t))
         Assert.True(File.Exists(Path.Combine(profiles, "Next", "config.ini")))
+
+        ' The first start's profile prompt makes one folder of the name, as the profile manager does.
+        Dim firstRoot = Path.Combine(Root, "first")
+        RunUi(Sub()
+                  Using prompt As New Dialogs(Sub(box)
+                                                  box.Controls.OfType(Of TextBox)().First().Text = "Club/Contest"
+                                                  box.AcceptButton.PerformClick()
+                                              End Sub)
+                      Assert.Equal("Club_Contest", CallShared(GetType(Program), "CreateInitialProfile", firstRoot))
+                  End Using
+              End Sub)
+        Assert.Equal({"Club_Contest"}, Directory.GetDirectories(firstRoot).Select(AddressOf Path.GetFileName))
     End Sub
 
     <Fact>
@@ -120,6 +132,11 @@ Public Class MainWindowTests
                   Assert.True(f.Visible)
                   Dim screenCenter = Screen.FromControl(f).WorkingArea
                   Assert.InRange(f.Left + f.Width \ 2, screenCenter.Left + screenCenter.Width \ 2 - 2, screenCenter.Left + screenCenter.Width \ 2 + 2)
+
+                  ' A shutdown closes the window although hide-on-close is on.
+                  Dim shutdown As New FormClosingEventArgs(CloseReason.WindowsShutDown, False)
+                  CallPrivate(f, "Form1_FormClosing", f, shutdown)
+                  Assert.False(shutdown.Cancel)
               End Sub)
     End Sub
 
