@@ -709,8 +709,6 @@ Public Class Form1
         ' configuration itself.
         _runtime.GlobalConf.SetValue("General", "NextProfile", selectedProfile)
 
-        ' Set first, as for Exit, so hide-on-close does not cancel the restart's close.
-        ExitRequested = True
         Application.Restart()
 
     End Sub
@@ -991,8 +989,8 @@ Public Class Form1
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
 
         ' Closing only hides the window when hide-on-close is set, no explicit exit was requested
-        ' and the user closes it; a shutdown still closes. Exit from either menu or from
-        ' RequestExit sets ExitRequested.
+        ' and the user closes it; a shutdown or the profile switch's restart still closes. Exit
+        ' from either menu or from RequestExit sets ExitRequested.
         If Not ExitRequested Then
             If cbHideOnClose.Checked AndAlso e.CloseReason = CloseReason.UserClosing Then
                 e.Cancel = True
