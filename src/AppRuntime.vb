@@ -1,5 +1,3 @@
-Imports System.Windows
-
 Public Class AppRuntime
     Public Property ProfileName As String
     Public Property ProfilePath As String

@@ -1,5 +1,4 @@
 Imports Flex.Smoothlake.FlexLib
-Imports System.Drawing
 Imports NAudio.CoreAudioApi
 Imports NAudio.Wave
 Imports System.IO

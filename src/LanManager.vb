@@ -1,4 +1,3 @@
-Imports System
 Imports Flex.Smoothlake.FlexLib
 
 

@@ -1,5 +1,3 @@
-Imports System.Windows.Forms
-
 ''' <summary>
 ''' Edits a slot's global and local shortcuts. The caller's check returns an error message, or
 ''' Nothing when the pair is acceptable.

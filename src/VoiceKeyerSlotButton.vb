@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.Drawing.Imaging
-Imports System.Linq.Expressions
 
 ''' <summary>
 ''' Minimaler Button mit direkter State-Verwaltung statt Boolean-Flags.
