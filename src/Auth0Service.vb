@@ -33,7 +33,7 @@ Public Class Auth0Service
 
             ' Saved even when the id token is empty, so a later start can still try a silent
             ' refresh.
-            Call SecureTokenStorage.SaveToken(_refreshToken)
+            SecureTokenStorage.SaveToken(_refreshToken)
 
             Return Not String.IsNullOrEmpty(_jwt)
         End If
@@ -62,7 +62,7 @@ Public Class Auth0Service
         Catch
             ' Any failure, including a response without "id_token", drops the stored token so the
             ' next start does not retry it.
-            Call SecureTokenStorage.DeleteToken()
+            SecureTokenStorage.DeleteToken()
             Return False
         End Try
     End Function

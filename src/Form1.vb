@@ -251,8 +251,7 @@ Public Class Form1
         ' exclusive by their CheckedChanged handlers.
         If cbAutoLan.Checked AndAlso radios IsNot Nothing AndAlso radios.Count > 0 AndAlso Not _autoConnectAttempted AndAlso _radioSession Is Nothing Then
             _autoConnectAttempted = True
-            Dim first As Radio = radios(0)
-            ConnectLocalRadio(first)
+            ConnectLocalRadio(radios(0))
         End If
 
 
@@ -280,8 +279,7 @@ Public Class Form1
 
         If cbAutoWan.Checked AndAlso radios IsNot Nothing AndAlso radios.Count > 0 AndAlso Not _autoConnectAttempted AndAlso _radioSession Is Nothing Then
             _autoConnectAttempted = True
-            Dim first As Radio = radios(0)
-            ConnectWanRadio(first)
+            ConnectWanRadio(radios(0))
         End If
 
     End Sub

@@ -102,7 +102,7 @@ Public Class RadioSession
             Log("Frequency: " & slice.Freq.ToString("F6"))
         End If
         If e.PropertyName = "DAXChannel" Then
-            Log("DAXChannel: " & CStr(slice.DAXChannel))
+            Log("DAXChannel: " & slice.DAXChannel)
         End If
     End Sub
 
@@ -213,14 +213,12 @@ Public Class RadioSession
                                    End If
                                    ' Client is alive if at least one slice belongs to it
                                    ' AND that slice is the transmit slice
-                                   Dim result = slices.Any(Function(s)
-                                                               ' A slice belongs to a client when their
-                                                               ' ClientHandle values match.
-                                                               Return s.ClientHandle = client.ClientHandle AndAlso
-                                                                      s.IsTransmitSlice
-                                                           End Function)
-
-                                   Return result
+                                   Return slices.Any(Function(s)
+                                                         ' A slice belongs to a client when their
+                                                         ' ClientHandle values match.
+                                                         Return s.ClientHandle = client.ClientHandle AndAlso
+                                                                s.IsTransmitSlice
+                                                     End Function)
                                End Function)
         End Get
     End Property

@@ -81,16 +81,14 @@ Public Class Updater
                         Me.Invoke(Sub()
                                       Me.lblThisVersion.Text = currentVersion
                                       Me.lblLatestVersion.Text = versionInfo
-                                      Dim screenWidth As Integer = My.Computer.Screen.Bounds.Width
-                                      Dim screenHeight As Integer = My.Computer.Screen.Bounds.Height
                                       Dim centerX As Integer
                                       Dim centerY As Integer
 
 
                                       ' Puts the form's top-left corner at the screen centre. On a
                                       ' 1920x1080 screen that is (960, 540).
-                                      centerX = (screenWidth / 2)
-                                      centerY = (screenHeight / 2)
+                                      centerX = (My.Computer.Screen.Bounds.Width / 2)
+                                      centerY = (My.Computer.Screen.Bounds.Height / 2)
 
                                       Me.lblTitle.Text = Application.ProductName & " - Update available"
                                       closecounter = 6
