@@ -52,11 +52,11 @@ Public Class Auth0Service
                 {"refresh_token", _refreshToken}
             }
 
-            Dim JWT As JObject = Await _auth0Client.GetDelegationToken(ClientId, payload)
+            Dim response As JObject = Await _auth0Client.GetDelegationToken(ClientId, payload)
 
-            If JWT Is Nothing Then Return False
+            If response Is Nothing Then Return False
 
-            _jwt = JWT("id_token").ToString()
+            _jwt = response("id_token").ToString()
 
             Return Not String.IsNullOrEmpty(_jwt)
         Catch
@@ -81,11 +81,11 @@ Public Class Auth0Service
 
         ' Unlike TryRefreshLoginAsync, exceptions from this call reach the caller and the stored
         ' token is kept.
-        Dim JWT As JObject = Await _auth0Client.GetDelegationToken(ClientId, payload)
+        Dim response As JObject = Await _auth0Client.GetDelegationToken(ClientId, payload)
 
-        If JWT Is Nothing Then Return Nothing
+        If response Is Nothing Then Return Nothing
 
-        _jwt = JWT("id_token").ToString()
+        _jwt = response("id_token").ToString()
 
         Return _jwt
     End Function

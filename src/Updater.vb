@@ -16,7 +16,7 @@ Public Class Updater
         ShellExecute(Me.Handle, "open", "https://www.voicekeyer.example/flexvoicekeyer/", vbNullString, vbNullString, SW_SHOWNORMAL)
     End Sub
 
-    Private Sub updater_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub Updater_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         DarkModeHelper.UseImmersiveDarkMode(Me.Handle, True)
     End Sub
 

@@ -845,10 +845,10 @@ Partial Public Class VoiceKeyerForm
             Exit Sub
         End If
 
-        Dim enumeratorEx As New MMDeviceEnumerator()
-        Dim devices = enumeratorEx.EnumerateAudioEndPoints(DataFlow.Capture, DeviceState.Active)
+        Dim enumerator As New MMDeviceEnumerator()
+        Dim devices = enumerator.EnumerateAudioEndPoints(DataFlow.Capture, DeviceState.Active)
         Dim targetDevice As MMDevice = devices.FirstOrDefault(Function(dev) dev.FriendlyName = deviceName)
-        enumeratorEx.Dispose()
+        enumerator.Dispose()
 
         If targetDevice Is Nothing Then
             MessageBox.Show("Configured recording device not found.")
