@@ -38,7 +38,7 @@ Public NotInheritable Class Logger
     ' ======================================================================
     '  INITIALISIERUNG
     ' ======================================================================
-    Public Shared Sub Initialize(profilePath As String, enabled As Boolean)
+    Public Shared Sub Initialize(basePath As String, enabled As Boolean)
         ' A running logger ignores later calls until Shutdown; one initialized disabled can still
         ' be started.
         If _initialized AndAlso _enabled Then Return
@@ -50,7 +50,7 @@ Public NotInheritable Class Logger
             Return
         End If
 
-        Dim logsDir = IO.Path.Combine(profilePath, "Logs")
+        Dim logsDir = Path.Combine(basePath, "Logs")
         If Not Directory.Exists(logsDir) Then
             Directory.CreateDirectory(logsDir)
         End If
