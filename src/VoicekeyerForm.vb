@@ -856,7 +856,7 @@ Partial Public Class VoiceKeyerForm
         End If
 
         Dim fileName As String = _runtime.Config.GetSlotFile(slotIndex)
-        Dim slotFile As String = IO.Path.Combine(_runtime.ProfilePath, fileName)
+        Dim slotFile As String = Path.Combine(_runtime.ProfilePath, fileName)
         ' Recording overwrites the slot file. The old file is deleted before capture starts.
         If File.Exists(slotFile) Then
             File.Delete(slotFile)
@@ -1144,7 +1144,7 @@ Partial Public Class VoiceKeyerForm
             Logger.Write("PlaySlotAsync: After Dax")
             Logger.Write("PlaySlotAsync: Before read audiofile")
             Using audioFile As New AudioFileReader(fullPath)
-                _audioOutputDevice = New WasapiOut(_cachedTxDevice, NAudio.CoreAudioApi.AudioClientShareMode.Shared, False, 40)
+                _audioOutputDevice = New WasapiOut(_cachedTxDevice, AudioClientShareMode.Shared, False, 40)
                 _audioOutputDevice.Init(PeakNormalizer.Prepare(audioFile, _runtime.Config.GetBoolean("Slot" & slotIndex, "NormalizeVolume", False)))
                 _runtime.RadioSession.SetMox(True)
                 Dim playbackCompletion As New TaskCompletionSource(Of Boolean)()
