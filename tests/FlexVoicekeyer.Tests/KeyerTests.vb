@@ -40,7 +40,7 @@ Public Class KeyerTests
 
     Private Function Open(Optional connected As Boolean = True) As VoiceKeyerForm
         _dialogs = New Dialogs(AddressOf AnswerDialog)
-                If connected Then
+        If connected Then
             _session = ConnectedSession("LAN-1")
             _runtime.RadioSession = _session
         End If
@@ -105,7 +105,7 @@ Public Class KeyerTests
                                 dialog.Controls(0).Controls.OfType(Of TextBox)().Single().Text = "73 QRZ"
                                 dialog.DialogResult = DialogResult.OK
                             End Sub
-                  f.GetType().GetField("_contextSlotIndex", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(f, 3)
+                  ContextMenuOn(3)
                   CallPrivate(f, "ContextRename_Click", Nothing, EventArgs.Empty)
                   Assert.Equal("73 QRZ", Slot(3).Text)
                   Assert.Equal("73 QRZ", _runtime.Config.GetSlotName(3))
