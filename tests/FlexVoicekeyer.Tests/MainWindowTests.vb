@@ -26,7 +26,7 @@ Public Class MainWindowTests
 
     Private Function Open() As Form1
         _dialogs = New Dialogs()
-                _form = New Form1(_runtime)
+        _form = New Form1(_runtime)
         _form.Show()
         Rediscover()
         Return _form
